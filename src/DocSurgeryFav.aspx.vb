@@ -115,7 +115,7 @@ Public Class EMR_DocSurgeryFav
     Protected Sub btSave_Click(sender As Object, e As System.EventArgs) Handles btSave.ServerClick
         If grdSurgery.Rows.Count > 0 Then
             If SaveFavourite() Then
-                loadDiagnosis(False)
+                loadDiagnosis(CBool(hidFav.Value))
                 RunScript("ShowSuccess();")
             End If
         Else

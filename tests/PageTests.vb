@@ -58,6 +58,9 @@ Public Class PageTests
         Send(Page, "__EVENTTARGET", "btSave", "grdSurgery$ctl02$chkMark", "on", "grdSurgery$ctl03$chkMark", Nothing)
         Assert.Contains("ShowSuccess()", html)
         Assert.Equal("S1* S2", rows)
+        Send(Page, "__EVENTTARGET", "btnViewFavourites")
+        Send(Page, "__EVENTTARGET", "btSave")
+        Assert.Equal("S1*", rows)
     End Sub
 
     <Fact>
