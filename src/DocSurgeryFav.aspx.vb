@@ -56,25 +56,24 @@ Public Class EMR_DocSurgeryFav
         End Try
     End Sub
 
-    Private Function loadDiagnosis(bFavourite As Boolean) As Boolean
-        Dim bll As New DiagnosisBLL
-        Dim dtDiag As New DataTable
+    Private Function loadSurgeries(bFavourite As Boolean) As Boolean
+        Dim dtSurgery As New DataTable
         hidFav.Value = bFavourite
         Dim SurgeryRequestBLL As IPSurgeryRequestBLL = New IPSurgeryRequestBLL()
 
         Try
             If hidDoctor.Value <> "" Then
 
-                dtDiag = SurgeryRequestBLL.GetSurgeryNameByType("", txtSurgery.Value, Session("HoCode"), bFavourite, hidDoctor.Value)
+                dtSurgery = SurgeryRequestBLL.GetSurgeryNameByType("", txtSurgery.Value, Session("HoCode"), bFavourite, hidDoctor.Value)
 
-                If dtDiag.Rows.Count > 0 Then
+                If dtSurgery.Rows.Count > 0 Then
                     If Val(hidHeight.Value) > 1 Then
                         grdSurgery.PageSize = Val(hidHeight.Value)
                     End If
-                    grdSurgery.DataSource = dtDiag
+                    grdSurgery.DataSource = dtSurgery
                     grdSurgery.DataBind()
                 Else
-                    grdSurgery.DataSource = dtDiag
+                    grdSurgery.DataSource = dtSurgery
                     grdSurgery.DataBind()
                 End If
             End If
@@ -108,14 +107,14 @@ Public Class EMR_DocSurgeryFav
             Exit Sub
         End If
 
-        loadDiagnosis(False)
+        loadSurgeries(False)
 
     End Sub
 
     Protected Sub btSave_Click(sender As Object, e As System.EventArgs) Handles btSave.ServerClick
         If grdSurgery.Rows.Count > 0 Then
             If SaveFavourite() Then
-                loadDiagnosis(CBool(hidFav.Value))
+                loadSurgeries(CBool(hidFav.Value))
                 RunScript("ShowSuccess();")
             End If
         Else
@@ -195,13 +194,13 @@ Public Class EMR_DocSurgeryFav
             Exit Sub
         End If
 
-        loadDiagnosis(True)
+        loadSurgeries(True)
     End Sub
 
     Protected Sub grdSurgery_PageIndexChanging(sender As Object, e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdSurgery.PageIndexChanging
         If SaveFavourite() Then
             grdSurgery.PageIndex = e.NewPageIndex
-            loadDiagnosis(CBool(hidFav.Value))
+            loadSurgeries(CBool(hidFav.Value))
         End If
     End Sub
 

@@ -22,9 +22,6 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
     End Class
 
-    Public Class DiagnosisBLL
-    End Class
-
     Public Class IPSurgeryRequestBLL
         ' The hospital's surgeries whose name holds surgeryName, with whether each is the doctor's favourite.
         Public Function GetSurgeryNameByType(surgeryType As String, surgeryName As String, hoCode As String, favouriteOnly As Boolean, doCode As String) As DataTable
