@@ -40,12 +40,11 @@ Public Class EMR_DocSurgeryFav
                 Dim objCriteria As Criteria
                 hidDoctor.Value = Session("DoCode")
                 Dim DocBll As New DoctorBLL()
-                docDto = New DoctorDto
 
                 objCriteria = New Criteria
                 objCriteria.Add("DoCode", "=", Session("DoCode"), "")
 
-                docDto = DirectCast(DocBll.Retrieve(objCriteria)(0), DoctorDto)
+                docDto = DocBll.Retrieve(objCriteria)(0)
                 txtDoctor.Value = StrConv(docDto.DocName, VbStrConv.ProperCase)
 
                 grdSurgery.DataSource = dtSurgery
@@ -91,7 +90,7 @@ Public Class EMR_DocSurgeryFav
     End Function
 
     Private Sub RunScript(Script As String)
-        ScriptManager.RegisterClientScriptBlock(Me, Me.[GetType](), DateTime.Now.ToString("yyyyMMddHHmmss") & CStr(Rnd(1500)), Script, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & CStr(Rnd(1500)), Script, True)
     End Sub
 
     Protected Sub btnSearch_Click(sender As Object, e As System.EventArgs) Handles btnSearch.ServerClick
@@ -151,14 +150,12 @@ Public Class EMR_DocSurgeryFav
                 For rowIndex = 0 To (grdSurgery.Rows.Count - 1)
 
                     surgeryFav = New SurgeryFavourite
-                    chkMark = New HtmlInputCheckBox
-
                     chkMark = CType(.Rows(rowIndex).FindControl("chkMark"), HtmlInputCheckBox)
 
 
                     surgeryFav.Favourite = CStr(chkMark.Checked)
                     surgeryFav.DoCode = hidDoctor.Value.Trim()
-                    surgeryFav.srCode = CStr((CType(.Rows(rowIndex).FindControl("hidSurgeryCode"), HtmlInputHidden)).Value.Trim())
+                    surgeryFav.srCode = CType(.Rows(rowIndex).FindControl("hidSurgeryCode"), HtmlInputHidden).Value.Trim()
 
                     surgeryList.Add(surgeryFav)
 
