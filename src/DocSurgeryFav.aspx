@@ -13,7 +13,7 @@
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <h3 id="lblTitle" runat="server">Surgery Favourites</h3>
   <input type="hidden" id="hidHeight" runat="server" />
-  <asp:UpdatePanel ID="ScriptManager2" runat="server"><ContentTemplate>
+  <asp:UpdatePanel ID="UpdatePanel1" runat="server"><ContentTemplate>
     Doctor <input type="text" id="txtDoctor" runat="server" />
     <input type="hidden" id="hidDoctor" runat="server" />
     Surgery <input type="text" id="txtSurgery" runat="server" />

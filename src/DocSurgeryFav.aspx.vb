@@ -27,7 +27,7 @@ Public Class EMR_DocSurgeryFav
     Protected WithEvents btSave As Global.System.Web.UI.HtmlControls.HtmlButton
     Protected WithEvents btnCancel As Global.System.Web.UI.HtmlControls.HtmlButton
     Protected WithEvents btnClose As Global.System.Web.UI.HtmlControls.HtmlButton
-    Protected WithEvents ScriptManager2 As Global.System.Web.UI.UpdatePanel
+    Protected WithEvents UpdatePanel1 As Global.System.Web.UI.UpdatePanel
     Protected WithEvents DocSurgeryFavForm As Global.System.Web.UI.HtmlControls.HtmlForm
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
